@@ -80,7 +80,7 @@ Public Class Process
         End If
 
         ' /repair was required for build 1091
-        If Start.m_sArgs(2).Equals("/repair") And m_bDevEnv10 Then
+        If Start.m_sArgs(2).ToLower.Equals("/repair") And m_bDevEnv10 Then
             Dim rToolbars1 As Microsoft.Win32.RegistryKey = Nothing
             Try
                 ' Failures opening or writing this key are ignored.
@@ -161,8 +161,7 @@ Public Class Process
         End Try
 
         ' Only /repair puts the saved LoadBehavior back; /remove leaves the add-in disabled.
-        ' Equals is case-sensitive, so only a lowercase "/repair" matches here.
-        If Start.m_sArgs(2).Equals("/repair") Then
+        If Start.m_sArgs(2).ToLower.Equals("/repair") Then
             If Not rAddIn Is Nothing Then
                 Try
                     rAddIn.SetValue("LoadBehavior", iInitialLoadBehavior)
