@@ -14,11 +14,7 @@ Public Class Form1
         statusStrip1.Refresh()
     End Sub
 
-    Private Sub btnRepair_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRepair.Click
-        RaiseEvent DoProcess(cboVsName.Text, True)
-    End Sub
-
-    Private Sub btnRemove_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRemove.Click
-        RaiseEvent DoProcess(cboVsName.Text, False)
+    Private Sub btnAction_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRepair.Click, btnRemove.Click
+        RaiseEvent DoProcess(cboVsName.Text, sender Is btnRepair)
     End Sub
 End Class
