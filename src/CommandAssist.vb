@@ -64,6 +64,9 @@ Public Class Process
 
             'if Vs2010 is installed in the machine
             m_bDevEnv10 = If(oRegHiveKey Is Nothing, False, True)
+            If Not oRegHiveKey Is Nothing Then
+                oRegHiveKey.Close()
+            End If
         End If
 
         Return True
@@ -94,6 +97,7 @@ Public Class Process
                 Catch
 
                 End Try
+                rToolbars1.Close()
             End If
         End If
 
@@ -140,25 +144,23 @@ Public Class Process
         End Try
 
 
-        ' Exiting here also skips the LoadBehavior restore below, so the add-in stays disabled
-        ' even for /repair.
+        ' Without a session the commands stay, and /repair still restores the LoadBehavior below.
         If dteMain Is Nothing Then
             MsgBox("Could not create devenv.exe session", MsgBoxStyle.Critical, "Error")
-            Exit Sub
+        Else
+            frmX.UpdateStatus(sDescriptiveVsVersion & " - session created")
+
+            RemoveCodeSMART_UI(dteMain, sDescriptiveVsVersion & " - ")
+
+            frmX.UpdateStatus(sDescriptiveVsVersion & " - closing session...")
+
+            Try
+                ' Errors from Quit are ignored so that the /repair restore below still runs.
+                dteMain.Quit()
+            Catch
+
+            End Try
         End If
-
-        frmX.UpdateStatus(sDescriptiveVsVersion & " - session created")
-
-        RemoveCodeSMART_UI(dteMain, sDescriptiveVsVersion & " - ")
-
-        frmX.UpdateStatus(sDescriptiveVsVersion & " - closing session...")
-
-        Try
-            ' Errors from Quit are ignored so that the /repair restore below still runs.
-            dteMain.Quit()
-        Catch
-
-        End Try
 
         ' Only /repair puts the saved LoadBehavior back; /remove leaves the add-in disabled.
         If Start.m_sArgs(2).ToLower.Equals("/repair") Then
@@ -171,6 +173,10 @@ Public Class Process
                     Start.ExceptionMessage("Exception while writing to the registry. You will have to manually re-enable CodeSMART from the VS 'Add-in Manager'.", excp)
                 End Try
             End If
+        End If
+
+        If Not rAddIn Is Nothing Then
+            rAddIn.Close()
         End If
     End Sub
 
