@@ -206,8 +206,8 @@ Public Class Process
         frmX.UpdateStatus(StatusPart & "removing CodeSMART commands")
         ' Deletion happens in a second pass, so the Commands collection is not changed while it is
         ' being enumerated.
-        For Each objObject As EnvDTE.Command In alRelevantCommands
-            objObject.Delete()
+        For Each cmd As EnvDTE.Command In alRelevantCommands
+            cmd.Delete()
 
         Next
         frmX.UpdateStatus(StatusPart & "finished processing.")
