@@ -84,20 +84,20 @@ Public Class Process
 
         ' /repair was required for build 1091
         If Start.m_sArgs(2).ToLower.Equals("/repair") And m_bDevEnv10 Then
-            Dim rToolbars1 As Microsoft.Win32.RegistryKey = Nothing
+            Dim rToolbars As Microsoft.Win32.RegistryKey = Nothing
             Try
                 ' Failures opening or writing this key are ignored.
-                rToolbars1 = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\SyvoRix\CodeSMART 10\Settings\Toolbars", True)
+                rToolbars = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\SyvoRix\CodeSMART 10\Settings\Toolbars", True)
             Catch
 
             End Try
-            If Not rToolbars1 Is Nothing Then
+            If Not rToolbars Is Nothing Then
                 Try
-                    rToolbars1.SetValue("Initialized", 0)
+                    rToolbars.SetValue("Initialized", 0)
                 Catch
 
                 End Try
-                rToolbars1.Close()
+                rToolbars.Close()
             End If
         End If
 
