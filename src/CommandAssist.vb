@@ -63,7 +63,7 @@ Public Class Process
             End Try
 
             'if Vs2010 is installed in the machine
-            m_bDevEnv10 = If(oRegHiveKey Is Nothing, False, True)
+            m_bDevEnv10 = Not oRegHiveKey Is Nothing
             If Not oRegHiveKey Is Nothing Then
                 oRegHiveKey.Close()
             End If
